@@ -173,6 +173,8 @@ Module General
         End If
         SegId = GetLoadSeg(Temp)
         If SegId <> 0 Then
+            ' An existing case becomes the current one too, for a pressure that follows.
+            Temperature = Temp
             Return SegId
         Else
             Createload(Temp)
@@ -312,7 +314,7 @@ Module General
         Erase Nodes
         Erase Mtrl_Info
         LoadSegId = 0
-        numMtrl_Info = -1
+        numMtrl_Info = 0
         OletCentrPntsCount = 0
         Erase OletCentrPnts
         SupportPntsCount = 0

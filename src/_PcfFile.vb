@@ -47,6 +47,9 @@ Public Class _PcfFile
     ''' </summary>
     Public Function AllocateElement(ByVal Type As EType)
         Dim Item As Object
+        ' Elements take LoadSegId when they are created, so a file that gives no temperature or
+        ' pressure gets its 0-degree case here, before the first element, rather than in WriteLoads.
+        If numloads = 0 Then AllocateLoad(0)
         Select Case Type
             Case EType.Pipe : Item = New _Pipe
             Case EType.Elbow : Item = New _Elbow
@@ -143,12 +146,17 @@ Public Class _PcfFile
         Dim Item As Object = Nothing
         Dim Toks() As String
         Dim Indented As Boolean
+        Dim InMaterials As Boolean = False
         While Line <> "FINISH"
             Indented = Line.Length > Line.TrimStart().Length
             Line = ToSingleBlank(Line)
             Toks = Split(Line, " ")
-            If Not Indented Then Item = OpenBlock(Toks(0))
-            If Item Is Nothing Then
+            If Not Indented And Not InMaterials Then Item = OpenBlock(Toks(0))
+            If InMaterials Then
+                ' Every line goes to the newest entry; an ITEM-CODE line appends the next one.
+                If numMtrl_Info > 0 Then Item = Mtrl_Info(numMtrl_Info)
+                Item.Read(Line)
+            ElseIf Item Is Nothing Then
                 Select Case Toks(0)
                     Case "UNITS-BORE"
                         BoreUnits = Left(Toks(1), 2)
@@ -159,6 +167,14 @@ Public Class _PcfFile
                         WtUnits = Left(Toks(1), 2)
                     Case "PIPELINE-REFERENCE"
                         PipeLineRef = Toks(1)
+                    Case "PIPELINE-TEMP"
+                        LoadSegId = AllocateLoad(Toks(1))
+                    Case "PIPELINE-PRESSURE"
+                        LoadSegId = AddPressure(Toks(1))
+                    Case "MATERIALS"
+                        InMaterials = True
+                        ' Takes the lines before the first ITEM-CODE.
+                        Item = New _Material_Info
                 End Select
             ElseIf Indented Then
                 Item.Read(Line)
