@@ -132,6 +132,15 @@ Public Class _PcfFile
             Case "LAPJOINT-STUBEND" : AllocateElement(EType.Lapjoint_Stubend)
             Case "Y-PIECE-FITTING" : AllocateElement(EType.Y_Piece_Fitting)
             Case "ELBOW-TEED" : AllocateElement(EType.Elbo_Teed)
+            Case "SUPPORT"
+                numlnod = numlnod + 1
+                ReDim Preserve LNodes(numlnod)
+                LNodes(numlnod) = New _LNodes
+                ' The support's position is filled in place when its CO-ORDS line is read.
+                SupportPntsCount = SupportPntsCount + 1
+                ReDim Preserve SupportPnts(SupportPntsCount)
+                SupportPnts(SupportPntsCount) = LNodes(numlnod).Pos
+                Return LNodes(numlnod)
             Case Else : Return Nothing
         End Select
         Return element(numelements).pEtype
@@ -139,7 +148,7 @@ Public Class _PcfFile
 
     ''' <summary>
     ''' Reads General's Pcf file to its end. Every line is reduced to single blanks before any
-    ''' Read gets it.
+    ''' Read gets it. False, after a message that names the line, when a line cannot be read.
     ''' </summary>
     Public Function Read() As Boolean
         Dim Line As String = Pcf.Read()
@@ -147,53 +156,80 @@ Public Class _PcfFile
         Dim Toks() As String
         Dim Indented As Boolean
         Dim InMaterials As Boolean = False
+        LineNumber = 1
         While Line <> "FINISH"
-            Indented = Line.Length > Line.TrimStart().Length
-            Line = ToSingleBlank(Line)
-            Toks = Split(Line, " ")
-            If Not Indented And Not InMaterials Then Item = OpenBlock(Toks(0))
-            If InMaterials Then
-                ' Every line goes to the newest entry; an ITEM-CODE line appends the next one.
-                If numMtrl_Info > 0 Then Item = Mtrl_Info(numMtrl_Info)
-                Item.Read(Line)
-            ElseIf Item Is Nothing Then
-                Select Case Toks(0)
-                    Case "UNITS-BORE"
-                        BoreUnits = Left(Toks(1), 2)
-                        IsInchSixtenths = (Toks(1) = "INCH-SIXTEENTH")
-                    Case "UNITS-CO-ORDS"
-                        CoordUnits = Toks(1)
-                    Case "UNITS-WEIGHT"
-                        WtUnits = Left(Toks(1), 2)
-                    Case "PIPELINE-REFERENCE"
-                        PipeLineRef = Toks(1)
-                    Case "PIPELINE-TEMP"
-                        LoadSegId = AllocateLoad(Toks(1))
-                    Case "PIPELINE-PRESSURE"
-                        LoadSegId = AddPressure(Toks(1))
-                    Case "MATERIALS"
-                        InMaterials = True
-                        ' Takes the lines before the first ITEM-CODE.
-                        Item = New _Material_Info
-                End Select
-            ElseIf Indented Then
-                Item.Read(Line)
-            End If
+            Try
+                Indented = Line.Length > Line.TrimStart().Length
+                Line = ToSingleBlank(Line)
+                Toks = Split(Line, " ")
+                If Not Indented And Not InMaterials Then Item = OpenBlock(Toks(0))
+                If InMaterials Then
+                    ' Every line goes to the newest entry; an ITEM-CODE line appends the next one.
+                    If numMtrl_Info > 0 Then Item = Mtrl_Info(numMtrl_Info)
+                    Item.Read(Line)
+                ElseIf Item Is Nothing Then
+                    Select Case Toks(0)
+                        Case "UNITS-BORE"
+                            BoreUnits = Left(Toks(1), 2)
+                            IsInchSixtenths = (Toks(1) = "INCH-SIXTEENTH")
+                        Case "UNITS-CO-ORDS"
+                            CoordUnits = Toks(1)
+                        Case "UNITS-WEIGHT"
+                            WtUnits = Left(Toks(1), 2)
+                        Case "PIPELINE-REFERENCE"
+                            PipeLineRef = Toks(1)
+                        Case "PIPELINE-TEMP"
+                            LoadSegId = AllocateLoad(Toks(1))
+                        Case "PIPELINE-PRESSURE"
+                            LoadSegId = AddPressure(Toks(1))
+                        Case "MATERIALS"
+                            InMaterials = True
+                            ' Takes the lines before the first ITEM-CODE.
+                            Item = New _Material_Info
+                    End Select
+                ElseIf Indented Then
+                    Item.Read(Line)
+                End If
+            Catch
+                ShowError("Unable to read line " & LineNumber & " of PCF file '" & Pcf.FileName & "'. Conversion Failed.")
+                Return False
+            End Try
+            LineNumber = LineNumber + 1
             Line = Pcf.Read()
         End While
         Return True
     End Function
 
     ''' <summary>
-    ''' Runs over all elements of the run, not only those of the file this reader read.
+    ''' Runs over all elements of the run, not only those of the file this reader read. Olets and
+    ''' supports first split the pipes they lie inside, so that their nodes join the run.
     ''' </summary>
     Public Function Process() As Boolean
         Dim i As Integer
+        For i = 1 To OletCentrPntsCount
+            SplitPipes(OletCentrPnts(i))
+        Next
+        For i = 1 To SupportPntsCount
+            SplitPipes(SupportPnts(i))
+        Next
         For i = 1 To numelements
             element(i).pEtype.Process()
         Next
         Return True
     End Function
+
+    ''' <summary>
+    ''' Splits each pipe that Cp lies inside. It runs over the pieces that earlier splits appended,
+    ''' so one pipe can carry several olets and supports.
+    ''' </summary>
+    Private Sub SplitPipes(ByVal Cp As _Position)
+        Dim i As Integer
+        For i = 1 To numelements
+            If element(i).Etype = EType.Pipe AndAlso PointOnLine(element(i).pEtype.valP1, element(i).pEtype.valP2, Cp) Then
+                BreakPipe(i, Cp)
+            End If
+        Next
+    End Sub
 
     Public Function Write()
         Dim i As Integer

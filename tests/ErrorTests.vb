@@ -1,0 +1,46 @@
+Imports System.IO
+Imports Xunit
+
+Public Class ErrorTests
+    ''' <summary>
+    ''' Runs the program on a list of the PCF texts and returns the lines of its report, after
+    ''' checking that it showed a message and wrote no neutral file.
+    ''' </summary>
+    Private Function Report(ByVal Pcf As String) As String()
+        Dim Dir As String = NewFolder()
+        If Pcf IsNot Nothing Then File.WriteAllText(Path.Combine(Dir, "line1.pcf"), Pcf)
+        File.WriteAllText(Path.Combine(Dir, "list.txt"), "line1.pcf")
+        Assert.True(Start(Dir, "list.txt line.n 1.0") > 0)
+        Assert.False(File.Exists(Path.Combine(Dir, "line.n")))
+        Return File.ReadAllLines(Path.Combine(Dir, "line.rpt"))
+    End Function
+
+    <Fact>
+    Public Sub ALineThatCannotBeReadIsNamedInTheReport()
+        Assert.Equal({"Unable to read line 4 of PCF file 'line1.pcf'. Conversion Failed."}, Report("UNITS-CO-ORDS MM
+PIPE
+    END-POINT 0 0 0 150
+    END-POINT 1000 x 0 150
+"))
+    End Sub
+
+    <Fact>
+    Public Sub AListedPcfThatDoesNotExistIsReported()
+        Assert.Equal({"PCF file 'line1.pcf' does not exists. Conversion Failed."}, Report(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub APcfWithoutComponentsIsReported()
+        Assert.Equal({"No Piping components available. Check PCF file and Proceed."}, Report("UNITS-BORE MM
+WELD
+    END-POINT 0 0 0 150
+"))
+    End Sub
+
+    <Fact>
+    Public Sub WithoutArgumentsTheProgramStopsWithoutAReport()
+        Dim Dir As String = NewFolder()
+        Assert.True(Start(Dir, "") > 0)
+        Assert.Empty(Directory.GetFiles(Dir))
+    End Sub
+End Class
