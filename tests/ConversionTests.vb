@@ -67,4 +67,21 @@ PIPE
         Assert.Equal("11", Pipes(1).Split(","c)(5))
         Assert.Equal(3, Lines.Count(Function(L) L.StartsWith("MNODE,")))
     End Sub
+
+    ''' <summary>
+    ''' End points within 5 mm of each other share one node; farther apart they do not.
+    ''' </summary>
+    <Theory>
+    <InlineData("1004", 3)>
+    <InlineData("1006", 4)>
+    Public Sub EndPointsMeetWithinTheTolerance(ByVal Start As String, ByVal Nodes As Integer)
+        Dim Lines As String() = Convert("PIPE
+    END-POINT 0 0 0 150
+    END-POINT 1000 0 0 150
+PIPE
+    END-POINT " & Start & " 0 0 150
+    END-POINT 2000 0 0 150
+")
+        Assert.Equal(Nodes, Lines.Count(Function(L) L.StartsWith("MNODE,")))
+    End Sub
 End Class
