@@ -81,4 +81,11 @@ Public Module Runner
     Public Function Fields(ByVal Lines As String(), ByVal Prefix As String) As String()
         Return Lines.First(Function(L) L.StartsWith(Prefix)).Split(","c)
     End Function
+
+    ''' <summary>
+    ''' The number of the node at "x,y,z".
+    ''' </summary>
+    Public Function NodeAt(ByVal Lines As String(), ByVal At As String) As String
+        Return Lines.Single(Function(L) L.StartsWith("MNODE,") And L.EndsWith("," & At & ",2")).Split(","c)(1)
+    End Function
 End Module

@@ -16,7 +16,7 @@ SUPPORT
 SUPPORT
     CO-ORDS 0 0 0
 ")
-        Dim Node As Func(Of String, String) = Function(At) Lines.Single(Function(L) L.StartsWith("MNODE,") And L.EndsWith("," & At & ",2")).Split(","c)(1)
+        Dim Node As Func(Of String, String) = Function(At) NodeAt(Lines, At)
         Dim Start As String = Node("0,0,0"), Olet As String = Node("1000,0,0"), Support As String = Node("2000,0,0"), Finish As String = Node("3000,0,0")
         Dim Items As String() = Elements(Lines)
         ' The olet's own PI runs from the header to its branch; the other three are the pipe's pieces.
@@ -39,7 +39,7 @@ SUPPORT
     END-POINT 0 0 0 150
     END-POINT " & EndPoint & " 150
 " & String.Join("", Points.Take(Centres).Select(Function(P) "    CENTRE-POINT " & P & vbLf)))
-        Dim Node As Func(Of String, String) = Function(At) Lines.Single(Function(L) L.StartsWith("MNODE,") And L.EndsWith("," & At.Replace(" ", ",") & ",2")).Split(","c)(1)
+        Dim Node As Func(Of String, String) = Function(At) NodeAt(Lines, At.Replace(" ", ","))
         Dim Ends = Elements(Lines).Select(Function(E) String.Join(",", E.Split(","c).Skip(5).Take(2)))
         Dim Joints As String() = {"0 0 0", "300 300 0", "0 600 0"}.Take(Centres).Concat({EndPoint}).Select(Node).ToArray()
         Assert.Equal(Enumerable.Range(0, Centres).Select(Function(i) Joints(i) & "," & Joints(i + 1)), Ends)
