@@ -54,7 +54,7 @@ Module General
     Public Tolerance As Double
     Public BoreUnits As String = "MM"
     Public CoordUnits As String = "MM"
-    Public WtUnits As String = "KGS"
+    Public WtUnits As String = "KG"
     Public IsInchSixtenths As Boolean = False
     ''' <summary>
     ''' 1/16 = 0.0625, used to turn sixteenths of an inch into inches.
@@ -384,6 +384,7 @@ Module General
             If (CoordUnits = "MM" Or CoordUnits = "MM-HUNDREDTHS") Then
                 CoOrdFactor = (0.03937007874015748)
             End If
+            If CoordUnits = "MM-HUNDREDTHS" Then CoOrdFactor = 0.0003937007874015748
             Tolerance = 0.2
         End If
 
@@ -393,6 +394,7 @@ Module General
             If CoordUnits = "INCH" Then
                 CoOrdFactor = 25.4
             End If
+            If CoordUnits = "MM-HUNDREDTHS" Then CoOrdFactor = 0.01
             Tolerance = 5
         End If
         Return CoOrdFactor * Convert.ToDouble(x)
@@ -559,8 +561,7 @@ Module General
         Dim DirectCosineX As Double
         Dim DirectCosineY As Double
         Dim DirectCosineZ As Double
-        ' Cp must lie strictly inside the box spanned by the ends on all three axes, trying both
-        ' end orders.
+        ' Cp must lie inside the box spanned by the ends, or on its faces, on all three axes.
         If InBetweenPoints(P1, P2, Cp) = False Then
             If InBetweenPoints(P2, P1, Cp) = False Then Return False
         End If
@@ -577,10 +578,10 @@ Module General
         Return False
     End Function
     ''' <summary>
-    ''' Strict on every axis, so a point on a face of the box returns False.
+    ''' Takes the ends in either order on each axis; a point on a face of the box returns True.
     ''' </summary>
     Public Function InBetweenPoints(ByVal P1 As _Position, ByVal P2 As _Position, ByVal Cp As _Position) As Boolean
-        If Cp.x > P1.x And Cp.x < P2.x And Cp.y > P1.y And Cp.y < P2.y And Cp.z > P1.z And Cp.z < P2.z Then
+        If Cp.x >= Math.Min(P1.x, P2.x) And Cp.x <= Math.Max(P1.x, P2.x) And Cp.y >= Math.Min(P1.y, P2.y) And Cp.y <= Math.Max(P1.y, P2.y) And Cp.z >= Math.Min(P1.z, P2.z) And Cp.z <= Math.Max(P1.z, P2.z) Then
             Return True
         End If
         Return False
@@ -596,7 +597,7 @@ Module General
         ReDim Preserve NewArr(Arr.Length - 2)
         Dim i As Integer = 1
         Dim j As Integer = 1
-        While i < NewArr.Length - 1
+        While i < NewArr.Length
             If j <> index Then
                 NewArr(i) = Arr(j)
                 i = i + 1
@@ -672,7 +673,7 @@ Module General
         Dim Arguments As String()
         Dim PCFPath As String
         Arguments = GetCommandLineArgs()
-        If Arguments.GetUpperBound(0) = 0 Then
+        If Arguments.GetUpperBound(0) < 2 Then
             ShowError("Cannot Initialize Application")
             Exit Sub
         End If
@@ -689,7 +690,7 @@ Module General
             Initialize()
             NfilePath = Arguments(1)
             ' "C:\Out\Line1.n" gives "c:\out\line1.rpt".
-            LogFilename = Arguments(1).ToLower.Replace(".n", ".rpt")
+            LogFilename = System.IO.Path.ChangeExtension(Arguments(1).ToLower, ".rpt")
             If PCFFileNames.Length = 1 Then
                 ' SinglePCF Case
                 TransferSinglePCF()
@@ -745,12 +746,12 @@ Module General
     End Sub
 
     ''' <summary>
-    ''' Unlike the single-file path, each stage runs even when an earlier one fails.
+    ''' Like the single-file path, stops at the first failing stage but still writes the report.
     ''' </summary>
     Private Sub TransferMultiplePcf()
-        If Not MuliplePCFRead() Then Log2File()
-        If Not PcfFile.Process() Then Log2File()
-        If Not NFileWrite() Then Log2File()
+        If Not MuliplePCFRead() Then Log2File() : Exit Sub
+        If Not PcfFile.Process() Then Log2File() : Exit Sub
+        If Not NFileWrite() Then Log2File() : Exit Sub
         Log2File()
     End Sub
 
@@ -790,7 +791,10 @@ Module General
             End If
             If Not Pcf.OpenFileforReading() Then Return False
             PcfFile = New _PcfFile
-            PcfFile.Read()
+            If Not PcfFile.Read() Then
+                Pcf.CloseFile()
+                Return False
+            End If
             Pcf.CloseFile()
         Next
         If numelements = 0 Then

@@ -35,21 +35,22 @@ Public Class ConversionTests
     End Sub
 
     <Theory>
-    <InlineData("INCH", "6")>
-    <InlineData("INCH-SIXTEENTH", "96")>
-    Public Sub InchUnitsBecomeMillimetresAndPoundsKilograms(ByVal Bore As String, ByVal Size As String)
+    <InlineData("INCH", "6", "INCH", 2540000)>
+    <InlineData("INCH-SIXTEENTH", "96", "INCH", 2540000)>
+    <InlineData("INCH", "6", "MM-HUNDREDTHS", 1000)>
+    Public Sub InchAndHundredthUnitsBecomeMillimetresAndPoundsKilograms(ByVal Bore As String, ByVal Size As String, ByVal Coords As String, ByVal X As Double)
         Dim Lines As String() = Convert($"UNITS-BORE {Bore}
-UNITS-CO-ORDS INCH
+UNITS-CO-ORDS {Coords}
 UNITS-WEIGHT LBS
 PIPE
     END-POINT 0 0 0 {Size}
-    END-POINT 100 0 0 {Size}
+    END-POINT 100000 0 0 {Size}
     WEIGHT 10
 ")
         Dim Pipe As String = Elements(Lines).Single().Split(","c)(1)
         Assert.Equal(4.5359, Double.Parse(Fields(Lines, "MPROP,PI," & Pipe & ",1,")(5)), 4)
         Assert.Equal(152.4, Double.Parse(Fields(Lines, "MPROP,PI," & Pipe & ",3,")(4)), 6)
-        Assert.Equal(2540, Double.Parse(Fields(Lines, "MNODE,11,")(2)), 6)
+        Assert.Equal(X, Double.Parse(Fields(Lines, "MNODE,11,")(2)), 6)
     End Sub
 
     <Fact>

@@ -6,10 +6,10 @@ Public Class ErrorTests
     ''' Runs the program on a list of the PCF texts and returns the lines of its report, after
     ''' checking that it showed a message and wrote no neutral file.
     ''' </summary>
-    Private Function Report(ByVal Pcf As String) As String()
+    Private Function Report(ByVal Pcf As String, Optional ByVal List As String = "line1.pcf") As String()
         Dim Dir As String = NewFolder()
         If Pcf IsNot Nothing Then File.WriteAllText(Path.Combine(Dir, "line1.pcf"), Pcf)
-        File.WriteAllText(Path.Combine(Dir, "list.txt"), "line1.pcf")
+        File.WriteAllText(Path.Combine(Dir, "list.txt"), List)
         Assert.True(Start(Dir, "list.txt line.n 1.0") > 0)
         Assert.False(File.Exists(Path.Combine(Dir, "line.n")))
         Return File.ReadAllLines(Path.Combine(Dir, "line.rpt"))
@@ -30,6 +30,14 @@ PIPE
     End Sub
 
     <Fact>
+    Public Sub AMissingPcfOfSeveralStopsTheConversion()
+        Assert.Equal({"PCF file 'line2.pcf' does not exists. Conversion Failed."}, Report("PIPE
+    END-POINT 0 0 0 150
+    END-POINT 1000 0 0 150
+", "line1.pcf" & vbLf & "line2.pcf"))
+    End Sub
+
+    <Fact>
     Public Sub APcfWithoutComponentsIsReported()
         Assert.Equal({"No Piping components available. Check PCF file and Proceed."}, Report("UNITS-BORE MM
 WELD
@@ -37,10 +45,21 @@ WELD
 "))
     End Sub
 
-    <Fact>
-    Public Sub WithoutArgumentsTheProgramStopsWithoutAReport()
+    <Theory>
+    <InlineData("")>
+    <InlineData("list.txt line.n")>
+    Public Sub WithoutAllThreeArgumentsTheProgramStopsWithoutAReport(ByVal Arguments As String)
         Dim Dir As String = NewFolder()
-        Assert.True(Start(Dir, "") > 0)
-        Assert.Empty(Directory.GetFiles(Dir))
+        File.WriteAllText(Path.Combine(Dir, "list.txt"), "line1.pcf")
+        Assert.True(Start(Dir, Arguments) > 0)
+        Assert.Equal({"list.txt"}, Directory.GetFiles(Dir).Select(Function(F) Path.GetFileName(F)))
+    End Sub
+
+    <Fact>
+    Public Sub TheReportTakesTheNeutralFileNameWithItsOwnExtension()
+        Dim Dir As String = NewFolder()
+        File.WriteAllText(Path.Combine(Dir, "list.txt"), "line1.pcf")
+        Assert.True(Start(Dir, "list.txt line.new.n 1.0") > 0)
+        Assert.True(File.Exists(Path.Combine(Dir, "line.new.rpt")))
     End Sub
 End Class
