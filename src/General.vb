@@ -562,9 +562,7 @@ Module General
         Dim DirectCosineY As Double
         Dim DirectCosineZ As Double
         ' Cp must lie inside the box spanned by the ends, or on its faces, on all three axes.
-        If InBetweenPoints(P1, P2, Cp) = False Then
-            If InBetweenPoints(P2, P1, Cp) = False Then Return False
-        End If
+        If InBetweenPoints(P1, P2, Cp) = False Then Return False
         dist = Math.Sqrt(((P2.x - P1.x) ^ 2 + (P2.y - P1.y) ^ 2 + (P2.z - P1.z) ^ 2))
         DirectCosineX = (P2.x - P1.x) / dist
         DirectCosineY = (P2.y - P1.y) / dist
