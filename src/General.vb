@@ -46,7 +46,7 @@ Module General
     Public LineNumber As Integer = 1
     Public LogArr(0) As String
     Public LogInx As Int16
-    Public RamDomSeed As Integer = 1
+    Public RandomSeed As Integer = 1
     ''' <summary>
     ''' Merge distance for nodes, in base units. Decode_double sets it to 5 (SI) or 0.2 (ENGLISH),
     ''' so it is 0 until a coordinate is decoded.
@@ -55,11 +55,11 @@ Module General
     Public BoreUnits As String = "MM"
     Public CoordUnits As String = "MM"
     Public WtUnits As String = "KG"
-    Public IsInchSixtenths As Boolean = False
+    Public IsInchSixteenths As Boolean = False
     ''' <summary>
     ''' 1/16 = 0.0625, used to turn sixteenths of an inch into inches.
     ''' </summary>
-    Public InchSixtenths2Inch As Double = 1 / 16
+    Public InchSixteenths2Inch As Double = 1 / 16
     ''' <summary>
     ''' Paired by index with CoOrdConv: "MM" 1.0, "INCH" 25.4, "MM-HUNDREDTHS" 0.01.
     ''' </summary>
@@ -211,8 +211,8 @@ Module General
     ''' Distinctness is not checked.
     ''' </summary>
     Function GenerateUniqueNumber() As Double
-        RamDomSeed = RamDomSeed + 1
-        Randomize(10000000 + RamDomSeed)
+        RandomSeed = RandomSeed + 1
+        Randomize(10000000 + RandomSeed)
         Return Int((100000000 * Rnd()) + 100000000)
     End Function
     ''' <summary>
@@ -300,7 +300,7 @@ Module General
         Next
     End Sub
     ''' <summary>
-    ''' Clears per-model state. Unit settings, Tolerance, Temperature, the log and RamDomSeed keep
+    ''' Clears per-model state. Unit settings, Tolerance, Temperature, the log and RandomSeed keep
     ''' their values.
     ''' </summary>
     Sub Initialize()
@@ -424,7 +424,7 @@ Module General
         Dim Units As Double
         ' Sixteenths are turned into inches before the bore conversion: 96 gives 6, and under SI
         ' with "IN" that becomes 152.4.
-        If IsInchSixtenths Then x = InchSixtenths2Inch * Convert.ToDouble(x)
+        If IsInchSixteenths Then x = InchSixteenths2Inch * Convert.ToDouble(x)
         If BaseUnits = "ENGLISH" Then
             Units = 1
             If BoreUnits = "MM" Then Units = 0.03937007874015748
@@ -491,19 +491,19 @@ Module General
         Dim ep2 As New _Position
         Dim Cp1 As New _Position
         Dim CpMid As New _Position
-        ' End points are read before CreateNewElobow, because after it element(numelements) is the
+        ' End points are read before CreateNewElbow, because after it element(numelements) is the
         ' new elbow.
         ep1 = element(numelements).pEtype.valp1
         ep2 = element(numelements).pEtype.valP2
         Cp1 = element(numelements).pEtype.valcpoint
         CpMid = MidPoint(Cp1, CPnt2)
-        CreateNewElobow()
+        CreateNewElbow()
         element(numelements - 1).pEtype.valP2 = CpMid
         element(numelements).pEtype.valP1 = CpMid
         element(numelements).pEtype.valCpoint = CPnt2
         element(numelements).pEtype.valP2 = ep2
     End Function
-    Public Sub CreateNewElobow()
+    Public Sub CreateNewElbow()
         PcfFile.AllocateElement(_PcfFile.EType.Elbow)
         ReturnElbow = True
     End Sub
@@ -747,7 +747,7 @@ Module General
     ''' Like the single-file path, stops at the first failing stage but still writes the report.
     ''' </summary>
     Private Sub TransferMultiplePcf()
-        If Not MuliplePCFRead() Then Log2File() : Exit Sub
+        If Not MultiplePCFRead() Then Log2File() : Exit Sub
         If Not PcfFile.Process() Then Log2File() : Exit Sub
         If Not NFileWrite() Then Log2File() : Exit Sub
         Log2File()
@@ -778,7 +778,7 @@ Module General
     ''' <summary>
     ''' Initialize runs once per run, so elements and nodes from all listed files build one model.
     ''' </summary>
-    Private Function MuliplePCFRead() As Boolean
+    Private Function MultiplePCFRead() As Boolean
         Dim PcfName As String
         For Each PcfName In PCFFileNames
             PcfName = PcfName.ToLower()

@@ -171,7 +171,7 @@ Public Class _PcfFile
                     Select Case Toks(0)
                         Case "UNITS-BORE"
                             BoreUnits = Left(Toks(1), 2)
-                            IsInchSixtenths = (Toks(1) = "INCH-SIXTEENTH")
+                            IsInchSixteenths = (Toks(1) = "INCH-SIXTEENTH")
                         Case "UNITS-CO-ORDS"
                             CoordUnits = Toks(1)
                         Case "UNITS-WEIGHT"
