@@ -839,11 +839,7 @@ Module General
     ''' </summary>
     Public Function GetFullPath(ByVal SourcePath As String) As String
         Dim fs As New Scripting.FileSystemObjectClass
-        Dim FileName As Object
-        FileName = DirectCast(fs, Scripting.IFileSystem3).GetBaseName(SourcePath) ' For File name
-        Dim FN As String
-        FN = FileName
-        Return FN.ToLower
+        Return fs.GetBaseName(SourcePath).ToLower
     End Function
 
 End Module
