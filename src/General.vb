@@ -263,9 +263,8 @@ Module General
         TimeinThisComputer = DateTime.Now
         Nfile.Write("! Model Design File : " & PcfFileName)
         Nfile.Write("! Line name(s)      : " & NeuFilename)
-        ' Fields are not zero-padded. Int32.GetHashCode returns the value itself, so the month is
-        ' written as its number.
-        Nfile.Write("Date                : " & TimeinThisComputer.Hour & ":" & TimeinThisComputer.Minute & ":" & TimeinThisComputer.Second & " " & TimeinThisComputer.Day & " " & TimeinThisComputer.Month.GetHashCode & " " & TimeinThisComputer.Year)
+        ' Fields are not zero-padded; the month is written as its number.
+        Nfile.Write("Date                : " & TimeinThisComputer.Hour & ":" & TimeinThisComputer.Minute & ":" & TimeinThisComputer.Second & " " & TimeinThisComputer.Day & " " & TimeinThisComputer.Month & " " & TimeinThisComputer.Year)
         Nfile.Write("PCF-to-PDN Translator Copy Right 2008")
         ' Any BaseUnits other than "ENGLISH" writes metric units.
         If BaseUnits = "ENGLISH" Then

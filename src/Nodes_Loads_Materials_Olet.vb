@@ -50,7 +50,7 @@ Public Class _LNodes
                 NX = Decode_double(totalinfo(1))
                 NY = Decode_double(totalinfo(2))
                 NZ = Decode_double(totalinfo(3))
-                AX = AY = AZ = 0
+                AX = 0 : AY = 0 : AZ = 0
                 TAM = True
 
             Case "ATTRIBUTE2" ' Loading
