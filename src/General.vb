@@ -82,7 +82,6 @@ Module General
     ''' earliest match.
     ''' </summary>
     Function AllocateMaterialInfo(ByVal Icode As String)
-        Dim Indx As Integer
         numMtrl_Info = numMtrl_Info + 1
         ReDim Preserve Mtrl_Info(numMtrl_Info)
         Mtrl_Info(numMtrl_Info) = New _Material_Info()
@@ -165,7 +164,6 @@ Module General
     ''' Returns the SegId of the case for this temperature, creating the case only when none exists.
     ''' </summary>
     Function AllocateLoad(ByVal Temp As Double) As Double
-        Dim Indx As Integer = 0
         Dim SegId As Double
         ' On an empty list the first case is created here, and the lookup below then finds it.
         If numloads = 0 Then
@@ -243,9 +241,7 @@ Module General
     ''' NodeNumber: 10, 11, 12, ...
     ''' </summary>
     Function AllocateNode(ByVal pos As _Position) As Integer
-        Dim i As Integer
         Dim Index As Integer
-        Dim FoundFlag As Boolean
 
         Index = GetNodeIndex(pos)
         If Index <> 0 Then Return Index
@@ -486,13 +482,11 @@ Module General
     ''' there, and the new one runs on to the old end with CPnt2 as its centre.
     ''' </summary>
     Public Function AddElbow(ByVal CPnt2 As _Position)
-        Dim ep1 As New _Position
-        Dim ep2 As New _Position
-        Dim Cp1 As New _Position
-        Dim CpMid As New _Position
+        Dim ep2 As _Position
+        Dim Cp1 As _Position
+        Dim CpMid As _Position
         ' End points are read before CreateNewElbow, because after it element(numelements) is the
         ' new elbow.
-        ep1 = element(numelements).pEtype.valp1
         ep2 = element(numelements).pEtype.valP2
         Cp1 = element(numelements).pEtype.valcpoint
         CpMid = MidPoint(Cp1, CPnt2)
@@ -517,8 +511,7 @@ Module General
     ''' </summary>
     Function BreakPipe(ByVal Inx As Integer, ByVal Cpnt As _Position)
         PcfFile.AllocateElement(_PcfFile.EType.Pipe)
-        Dim P As New _Pipe
-        P = element(Inx).pEtype
+        Dim P As _Pipe = element(Inx).pEtype
         ' The copy is taken before valp2 changes below, so the new piece keeps the original far
         ' end.
         element(numelements).pEtype.copy(P)
@@ -534,7 +527,6 @@ Module General
     Public Function PointOnLine(ByVal P1 As _Position, ByVal P2 As _Position, ByVal Cp As _Position) As Boolean
         Dim D1 As New _Vector
         Dim D2 As New _Vector
-        Dim DirCos As Double
         Dim D1mag As Double = GetDistance(P1, Cp)
         If D1mag < 0.001 Then Return False
         Dim D2mag As Double = GetDistance(P1, P2)
@@ -824,7 +816,6 @@ Module General
     ''' spaces give empty ones.
     ''' </summary>
     Function GetCommandLineArgs() As String()
-        Dim tmpStr As String
         Dim Argument() As String
         Dim CmdLineArgs As String
         Dim splitter As String = " "
